@@ -27,7 +27,7 @@ Public Class Form1
 
     ' --- Boss state
     Private boss As Enemy = Nothing
-    Private ReadOnly bossBullets As New List(Of Bullet)
+    Private bossBullets As List(Of Bullet)
 
     Public Sub New()
         Me.Text = "Vanguard (VB.NET)"
@@ -70,6 +70,8 @@ Public Class Form1
         ' lives, not the field's 5.
         playerLives = 3
         score = 0
+        boss = Nothing
+        bossBullets = New List(Of Bullet)()
     End Sub
 
     ' Key tracking for multi-key movement & firing
@@ -105,8 +107,8 @@ Public Class Form1
         CheckCollisions()
         ' Spawn boss if score passes threshold and none exists
         If boss Is Nothing AndAlso score >= 3000 Then
-            ' boss is only assigned here, and a defeated boss stays assigned with Alive False, so
-            ' this fires at most once while the form is open.
+            ' A defeated boss stays assigned with Alive False, so this fires at most once a game;
+            ' InitGameData clears boss for the next game.
             SpawnBoss()
         End If
 
@@ -464,7 +466,7 @@ Public Class Form1
         ' Spawn boss at right edge roughly centered
         Dim x As Single = Me.ClientSize.Width + 150
         Dim y As Single = Me.ClientSize.Height / 2
-        boss = New Enemy(New PointF(x, y), New PointF(-1.5F, 0))
+        boss = New Enemy(New PointF(x, y), New PointF(0, -1.5F))
         boss.HP = 500
     End Sub
 
