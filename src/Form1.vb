@@ -72,6 +72,7 @@ Public Class Form1
         score = 0
         boss = Nothing
         bossBullets = New List(Of Bullet)()
+        explosions.Clear()
     End Sub
 
     ' Key tracking for multi-key movement & firing
@@ -260,7 +261,7 @@ Public Class Form1
             Next
             ' when bullet reach the boss
 
-            If boss IsNot Nothing AndAlso boss.Alive Then
+            If b.Alive AndAlso boss IsNot Nothing AndAlso boss.Alive Then
                 Dim bossCircle As New RectangleF(boss.Pos.X - 60, boss.Pos.Y - 60, 120, 120)
                 If bossCircle.IntersectsWith(b.Rect) Then
                     ' Each boss hit removes BULLET_SPEED (10) HP, so the 500 HP set in SpawnBoss
@@ -309,6 +310,7 @@ Public Class Form1
     End Sub
 
     Private Sub GameOver()
+        If IsDisposed Then Return
         ' Both timers stop before the modal box, because MessageBox pumps messages and Timer ticks
         ' would otherwise keep running the game under the dialog.
         gameTimer.Stop()
@@ -395,7 +397,7 @@ Public Class Form1
             ' Offset advances on every paint, not every game tick, so the scroll rate follows how
             ' often the form repaints.
             zones(i).Offset += 2 ' scroll speed
-            If zones(i).Offset > 200 Then zones(i).Offset = 0
+            If zones(i).Offset >= 160 Then zones(i).Offset = 0
 
             ' draw alternating blocks slightly offset to create parallax illusion
             Dim blockW = 80

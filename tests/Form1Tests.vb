@@ -180,6 +180,7 @@ Public Class Form1Tests
             Assert.Equal(3, Field(f, "playerLives"))
             Assert.Null(Field(f, "boss"))
             Assert.Empty(Field(f, "bossBullets"))
+            Assert.Empty(Field(f, "explosions"))
             Assert.True(Field(f, "gameTimer").Enabled AndAlso Field(f, "spawnTimer").Enabled)
             Field(f, "gameTimer").Stop()
             Field(f, "spawnTimer").Stop()
@@ -207,6 +208,7 @@ Public Class Form1Tests
             Loop Until Field(f, "bossBullets").Count > 0
             Release(f, Keys.S)
             PlaceEnemy(f, 400, 300)
+            Run(f, "CreateExplosion", New PointF(400, 300), 20)
             Press(f, Keys.Up)
             Press(f, Keys.R)
             Assert.Equal(New PointF(100, 290), Field(f, "playerPos"))
@@ -216,6 +218,7 @@ Public Class Form1Tests
             Assert.Empty(Field(f, "bullets"))
             Assert.Null(Field(f, "boss"))
             Assert.Empty(Field(f, "bossBullets"))
+            Assert.Empty(Field(f, "explosions"))
             Release(f, Keys.Up)
             SetField(f, "score", 3000)
             Tick(f)
