@@ -249,8 +249,7 @@ Public Class Form1
                         en.Alive = False
                         ' enemy destroyed
                         score += 100
-                        Dim center = New PointF(en.Pos.X, en.Pos.Y)
-                        CreateExplosion(center, 25)
+                        CreateExplosion(en.Pos, 25)
                     Else
                         ' only damaged
                         score += 25
@@ -270,7 +269,7 @@ Public Class Form1
                     b.Alive = False
                     If boss.HP <= 0 Then
                         boss.Alive = False
-                        CreateExplosion(New PointF(boss.Pos.X, boss.Pos.Y), 80)
+                        CreateExplosion(boss.Pos, 80)
                         score += 5000
                     End If
                 End If
@@ -285,7 +284,7 @@ Public Class Form1
                 ' boss bullet hits player (player takes damage)
                 bb.Alive = False
                 playerLives -= 1
-                CreateExplosion(New PointF(playerPos.X, playerPos.Y), 50)
+                CreateExplosion(playerPos, 50)
                 If playerLives <= 0 Then GameOver()
             End If
         Next
@@ -296,7 +295,7 @@ Public Class Form1
             Dim enemyCircle As New RectangleF(en.Pos.X - 12, en.Pos.Y - 12, 24, 24)
             If enemyCircle.IntersectsWith(playerRect) Then
                 ' Player takes collision damage - explosion at enemy's center
-                CreateExplosion(New PointF(en.Pos.X, en.Pos.Y), 20)
+                CreateExplosion(en.Pos, 20)
                 ' Touching the player destroys the enemy without awarding score.
                 en.Alive = False
                 playerLives -= 1
@@ -315,7 +314,7 @@ Public Class Form1
         ' would otherwise keep running the game under the dialog.
         gameTimer.Stop()
         spawnTimer.Stop()
-        Dim dr = MessageBox.Show("GAME OVER" & vbCrLf & ($"Score: {score}") & vbCrLf & "Retry?", "Vanguard", MessageBoxButtons.YesNo)
+        Dim dr = MessageBox.Show("GAME OVER" & vbCrLf & $"Score: {score}" & vbCrLf & "Retry?", "Vanguard", MessageBoxButtons.YesNo)
         If dr = DialogResult.Yes Then
             InitGameData()
             gameTimer.Start()
@@ -370,7 +369,7 @@ Public Class Form1
                 g.FillEllipse(b, bossRect)
             End Using
             ' boss health bar (top of screen)
-            Dim hpPct As Single = CSng(boss.HP) / 500.0F ' assume boss max HP 500 (set on spawn)
+            Dim hpPct As Single = boss.HP / 500.0F ' assume boss max HP 500 (set on spawn)
             ' The bar spans x 200 to 600, centred in the 800-wide client area.
             g.FillRectangle(Brushes.DarkRed, 200, 20, 400, 12)
             g.FillRectangle(Brushes.Red, 200, 20, 400 * hpPct, 12)
