@@ -1,6 +1,6 @@
 Public Class Form1
-    Private Const TICK_MS As Integer = 20
     ' --- Constants / Config
+    Private Const TICK_MS As Integer = 20
     Private Const PLAYER_SPEED As Integer = 6
     Private Const BULLET_SPEED As Integer = 10
     Private Const ENEMY_SPEED As Integer = 2
@@ -192,7 +192,7 @@ Public Class Form1
         Dim y As Single = rand.Next(40, Me.ClientSize.Height - 40)
         ' vx falls in (-4, -2] pixels per tick and vy in [-1.5, 1.5), so an enemy drifts left
         ' while bouncing between the bounds in UpdateEnemies.
-        Dim vx As Single = -(2 + CSng(rand.NextDouble() * 2)) ' moving left faster
+        Dim vx As Single = -(ENEMY_SPEED + CSng(rand.NextDouble() * 2)) ' moving left faster
         Dim vy As Single = CSng((rand.NextDouble() - 0.5) * 3)
         ' About 10% of enemies get 3 HP. Of the rest, 20% get 2 HP (18% overall), and the
         ' remaining 72% get 1.
@@ -263,9 +263,8 @@ Public Class Form1
             If b.Alive AndAlso boss IsNot Nothing AndAlso boss.Alive Then
                 Dim bossCircle As New RectangleF(boss.Pos.X - 60, boss.Pos.Y - 60, 120, 120)
                 If bossCircle.IntersectsWith(b.Rect) Then
-                    ' Each boss hit removes BULLET_SPEED (10) HP, so the 500 HP set in SpawnBoss
-                    ' takes 50 hits. Changing bullet speed also changes how tough the boss is.
-                    boss.HP -= BULLET_SPEED
+                    ' Each boss hit removes 10 HP, so the 500 HP set in SpawnBoss takes 50 hits.
+                    boss.HP -= 10
                     b.Alive = False
                     If boss.HP <= 0 Then
                         boss.Alive = False
@@ -431,12 +430,11 @@ Public Class Form1
             Dim speed As Double = 1 + rand.NextDouble() * 4
             Dim vx As Double = Math.Cos(angle) * speed
             Dim vy As Double = Math.Sin(angle) * speed
-            ' Life counts ticks, from 20 to 39 (TICK_MS plus up to TICK_MS-1). Changing the tick
-            ' interval also changes how long particles last.
+            ' Life counts ticks, from 20 to 39.
             ex.Particles.Add(New ExplosionParticle With {
             .Pos = center,
             .Vel = New PointF(CSng(vx), CSng(vy)),
-            .Life = TICK_MS + rand.Next(TICK_MS),
+            .Life = 20 + rand.Next(20),
             .Color = Color.FromArgb(255, rand.Next(180, 255), rand.Next(80), 0)
         })
         Next
